@@ -1,0 +1,365 @@
+Imports System.IO
+
+Module BELMETO_Strings
+#Region "String Reading"
+    Public StringReadIn(4) As Short
+    Public StringNames(4) As String
+    Public StringLocks(4) As Short
+
+
+    Public ScaleFactor As Double = 1
+    Public DontApplyScaleFactor As Short
+    ''' <summary>
+    ''' The ReDim bounds in setupglobalarrays are literals 4, 50 and 100. Change them together with
+    ''' these constants.
+    ''' </summary>
+    Public Const MaxNumberOfStrings As Short = 4
+    Public Const MaxNumberOfStringElements As Short = 50
+    Public Const MaxNumberOfVerticalElements As Short = 100
+
+    Public ChainageName As String
+    Public PluralChainageName As String
+    Public ShortChainageName As String
+
+    'add global string arrays here
+    Public NumHoriz() As Short
+    ''' <summary>
+    ''' Rows are the string number 0 to 4, and columns are the horizontal element, filled from 1.
+    ''' </summary>
+    Public ChStart(,), ChOrigin(,), EastOrigin(,), NorthOrigin(,), BrgOrigin(,), radius(,), RL(,) As Double
+    Public Numvert() As Short
+    Public LevChs(,), Level(,), LevRadius(,) As Double
+    Public NumRVert() As Short
+    Public RLevChs(,), RLevel(,), RLevRadius(,) As Double
+    Public NumCross() As Short
+    Public CrossChs(,) As Double
+    Public Cfl(,) As Single, AlternateL(,) As String, Cfr(,) As Single, AlternateR(,) As String
+    Public Super(,) As Short
+    Public NumWidth() As Short
+    Public WidthChs(,) As Double
+    Public WidthL1(,), WidthL2(,), WidthR1(,), WidthR2(,) As Single
+    Public NumLverge() As Short
+    Public VlChs(,) As Double
+    Public VlWidth(,), VlFOVdiff(,), VlBOVdiff(,), VlSlope(,), Vldist(,) As Single
+    Public VlAlternate(,) As String
+    Public NumRverge() As Short
+    Public VrChs(,) As Double
+    Public VrWidth(,), VrFOVdiff(,), VrBOVdiff(,), VrSlope(,), Vrdist(,) As Single
+    Public VrAlternate(,) As String
+    Public VertAlignCh(,) As Double
+    Public LVertAlignOffset(,), LEdgeOffset(,), RVertAlignOffset(,), REdgeOffset(,) As Object
+    Public NumAlignChs() As Short
+    Public XFallInterpollateOpt As Short
+    Public lowRail() As Short
+    Public LVertOffset(,), RVertOffset(,) As Object
+    Public LBatterChs(,), LVergeChs(,), LCarrChs(,), RCarrChs(,), RVergeChs(,), RBatterChs(,) As Double
+    Public LBatterXfall(,,) As Object
+    Public RBatterXfall(,,) As Object
+    Public LVergeXfall(,,) As Object
+    Public RVergeXfall(,,) As Object
+    Public LCarriageXfall(,,) As Object
+    Public RCarriageXfall(,,) As Object
+    Public LBatterWidth(,,) As Object
+    Public RBatterWidth(,,) As Object
+    Public LVergeWidth(,,) As Object
+    Public RVergeWidth(,,) As Object
+    Public LCarriageWidth(,,) As Object
+    Public RCarriageWidth(,,) As Object
+    Public NumLBatterChs(), NumLVergeChs(), NumLCarrChs(), NumRBatterChs(), NumRVergeChs(), NumRCarrChs() As Short
+    Public LineFileForString() As String
+    Public LBatResoil(,,), RBatResoil(,,), LVrgResoil(,,), RVrgResoil(,,) As Object
+    Public NumCtrVergeChs() As Short
+    Public CtrVergeChs(,) As Double
+    Public CtrVergeXfall(,,) As Object
+    Public CtrVergeWidth(,,) As Object
+    Public CtrVrgResoil(,,) As Object
+    Public alignmentOnlyRead() As Short
+    Public StringFileDateTimes() As Integer
+    Public StringReadFromSTG() As Short
+    ''' <summary>
+    ''' Must run before WriteOutString, which indexes these arrays. ReDim without Preserve clears
+    ''' all stored strings on every call.
+    ''' </summary>
+    Public Sub setupglobalarrays()
+        'Increase chs to maxpoints +1
+        ReDim NumHoriz(4), ChStart(4, 50), ChOrigin(4, 50), EastOrigin(4, 50), NorthOrigin(4, 50), BrgOrigin(4, 50), radius(4, 50), RL(4, 50)
+        ReDim Numvert(4), LevChs(4, 100), Level(4, 100), LevRadius(4, 100)
+        ReDim NumRVert(4), RLevChs(4, 100), RLevel(4, 100), RLevRadius(4, 100)
+        ReDim NumCross(4), CrossChs(4, 50), Cfl(4, 50), AlternateL(4, 50), Cfr(4, 50), AlternateR(4, 50), Super(4, 50)
+        ReDim NumWidth(4), WidthChs(4, 50), WidthL1(4, 50), WidthL2(4, 50), WidthR1(4, 50), WidthR2(4, 50)
+        ReDim NumLverge(4), VlChs(4, 50), VlWidth(4, 50), VlFOVdiff(4, 50), VlBOVdiff(4, 50), VlSlope(4, 50), Vldist(4, 50), VlAlternate(4, 50)
+        ReDim NumRverge(4), VrChs(4, 50), VrWidth(4, 50), VrFOVdiff(4, 50), VrBOVdiff(4, 50), VrSlope(4, 50), Vrdist(4, 50), VrAlternate(4, 50)
+        ReDim VertAlignCh(4, 50)
+        ReDim LVertAlignOffset(4, 50), LEdgeOffset(4, 50), RVertAlignOffset(4, 50), REdgeOffset(4, 50)
+        ReDim NumAlignChs(4), lowRail(4), LVertOffset(4, 50), RVertOffset(4, 50)
+        ReDim LBatterChs(4, 50), LVergeChs(4, 50), LCarrChs(4, 50), RCarrChs(4, 50), RVergeChs(4, 50), RBatterChs(4, 50)
+        ReDim LBatterXfall(4, 5, 50), RBatterXfall(4, 5, 50), LVergeXfall(4, 5, 50), RVergeXfall(4, 5, 50), LCarriageXfall(4, 5, 50), RCarriageXfall(4, 5, 50)
+        ReDim LBatterWidth(4, 5, 50), RBatterWidth(4, 5, 50), LVergeWidth(4, 5, 50), RVergeWidth(4, 5, 50), LCarriageWidth(4, 5, 50), RCarriageWidth(4, 5, 50)
+        ReDim NumLBatterChs(4), NumLVergeChs(4), NumLCarrChs(4), NumRBatterChs(4), NumRVergeChs(4), NumRCarrChs(4), LineFileForString(4)
+        ReDim LBatResoil(4, 5, 50), RBatResoil(4, 5, 50), LVrgResoil(4, 5, 50), RVrgResoil(4, 5, 50)
+        ReDim NumCtrVergeChs(4), CtrVergeChs(4, 50)
+        ReDim CtrVergeXfall(4, 5, 50), CtrVergeWidth(4, 5, 50), CtrVrgResoil(4, 5, 50)
+        ReDim alignmentOnlyRead(4), StringFileDateTimes(4)
+        Dim a As Short
+        For a = 0 To MaxNumberOfStrings
+            StringFileDateTimes(a) = 0
+        Next
+        ReDim StringReadFromSTG(4)
+    End Sub
+
+    ''' <summary>
+    ''' ProjectName is ByRef. In the project branch it receives the folder the alignment was written
+    ''' under.
+    ''' </summary>
+    Public Sub WriteOutString(ByVal stringnum As Integer, Optional ByVal DefaultName As String = "", Optional ByRef ProjectName As String = "")
+        Dim vFileName, FileName As String, c As Integer
+        Dim SaveFileDialog1 As New SaveFileDialog
+        Dim writetofile As Boolean
+
+        'new vars required
+        Dim BELMETOPath As String, LineString As String
+        FileName = ""
+        LineString = ""
+        BELMETOPath = ""
+        writetofile = False
+
+        ' With no horizontal elements, nothing is prompted or written.
+        If NumHoriz(stringnum) <= 0 Then
+            Exit Sub
+        End If
+
+        If DefaultName <> "" Then
+            SaveFileDialog1.FileName = DefaultName
+        End If
+
+        ' A passed ProjectName takes precedence over FindPaths.GetStringPath.
+        If ProjectName = "" Then
+            BELMETOPath = FindPaths.GetStringPath
+        Else
+            BELMETOPath = ProjectName
+        End If
+
+        If BELMETOPath <> "" Then
+            'this bit is for valid BELMETO projects
+            'BELMETOPath is as set for stdDataPath
+            ProjectName = BELMETOPath
+            'look for existing string files
+            vFileName = InputBox("Please enter a name for the new alignment.", "Export Alignment", DefaultName)
+            ' VB treats Nothing as an empty string here, so both Cancel and a blank entry skip
+            ' writing.
+            If vFileName <> Nothing Then
+                ' Example: a project folder C:\P and the name Road1 give C:\P\Road1\Road1.NST.
+                BELMETOPath = BELMETOPath & "\" & vFileName
+                If Not Directory.Exists(BELMETOPath) Then
+                    Directory.CreateDirectory(BELMETOPath)
+                End If
+                If File.Exists(BELMETOPath & "\" & vFileName & ".NST") Then
+                    If MsgBox(vFileName & " already exists. Do you want to overwrite the existing file?", MsgBoxStyle.YesNo, "Export Alignment") = MsgBoxResult.No Then
+                        Exit Sub
+                    End If
+                End If
+                FileName = BELMETOPath & "\" & vFileName & ".NST"
+                writetofile = True
+            End If
+
+        Else
+            'just copy the normal SaveAs Dialog
+            SaveFileDialog1.Filter = "BELMETO Alignment Files(*.nst)|*.NST|All Files (*.*)|*.*"
+            SaveFileDialog1.FilterIndex = 1
+            If SaveFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
+                writetofile = True
+                FileName = SaveFileDialog1.FileName
+            End If
+        End If
+
+        If writetofile Then
+            'Now Create file
+            Using sw As StreamWriter = File.CreateText(FileName)
+                sw.WriteLine("FORMAT - BELMETO NEW STRING FILE VERSION 1.0")
+                sw.WriteLine(" ")
+                sw.WriteLine("[HORIZONTAL ALIGNMENT]")
+                sw.WriteLine(";CH START     CH ORIGIN     EASTING       NORTHING      BEARING       RADIUS        RL")
+                ' One line per element, in the header's column order. Index 0 is never written.
+                For c = 1 To NumHoriz(stringnum)
+                    LineString = ChStart(stringnum, c).ToString & "," & ChOrigin(stringnum, c).ToString & "," & EastOrigin(stringnum, c).ToString & "," & NorthOrigin(stringnum, c) & "," & BrgOrigin(stringnum, c) & "," & radius(stringnum, c) & "," & RL(stringnum, c)
+                    sw.WriteLine(LineString)
+                Next
+                'write out Vertical Alignment Data
+                If Numvert(0) > 0 Then
+                    sw.WriteLine("[LEFT VERTICAL ALIGNMENT]")
+                    For c = 1 To Numvert(0)
+                        'LevChs, Level, LevRadius
+                        sw.WriteLine(LevChs(0, c).ToString & " , " & Level(0, c).ToString & "," & LevRadius(0, c))
+                    Next
+                End If
+
+                sw.Close()
+            End Using
+        End If
+    End Sub
+
+
+    ''' <summary>
+    ''' Converts one element, given by its start X1,Y1 and end X2,Y2, into origin form through the
+    ''' ByRef outputs. Bearings are in radians, clockwise from north, since sine feeds east and
+    ''' cosine feeds north.
+    ''' </summary>
+    Public Sub coordsToGeometry( _
+        ByVal eleType As Integer, _
+        ByVal X1 As Double, _
+        ByVal Y1 As Double, _
+        ByVal X2 As Double, _
+        ByVal Y2 As Double, _
+        ByVal StartCh As Double, _
+        ByVal startRadius As Double, _
+        ByVal nextRadius As Double, _
+        ByVal Length As Double, _
+        ByRef ChOrigin As Double, _
+        ByRef eastOrigin As Double, _
+        ByRef northOrigin As Double, _
+        ByRef BrgOrigin As Double, _
+        ByRef radius As Double, _
+        ByRef rl As Double _
+        )
+
+        Dim startCentreAngle As Double
+        Dim startCentreChanged As Double, nextCentreChanged As Double
+        Dim angle As Double, xLength As Double, yLength As Double, Length2 As Double, AA As Double
+        Dim tmpX As Double, tmpBearing As Double
+
+Start:
+
+        Select Case eleType
+            Case 0  'straight
+                ChOrigin = StartCh
+                radius = 0
+                rl = 0
+                RPC2(X1, Y1, X2, Y2, BrgOrigin, Length)
+                eastOrigin = X1
+                northOrigin = Y1
+            Case 1  'curve of constant radius
+                ChOrigin = StartCh
+                radius = startRadius
+                rl = 0
+                RPC2(X1, Y1, X2, Y2, tmpBearing, tmpX)
+                ' Asin is undefined when the chord exceeds the diameter, so the element is written
+                ' as a straight along the chord.
+                If tmpX > Math.Abs(2 * startRadius) Then
+                    BrgOrigin = tmpBearing
+                    Length = tmpX
+                    radius = 0
+                Else
+                    ' Worked example: R=100 and chord 100 give Asin(0.5) = 0.5236 rad, so the
+                    ' bearing turns 30° and the arc length is 104.72. A negative radius flips the
+                    ' turn, but the length stays positive.
+                    startCentreAngle = Math.Asin(tmpX / (2 * startRadius))
+                    BrgOrigin = tmpBearing - startCentreAngle
+                    Length = 2 * startCentreAngle * startRadius
+                End If
+                eastOrigin = X1
+                northOrigin = Y1
+            Case 2  'transition
+                ' A zero radius means straight. Using 1e20 keeps the divisions by radius finite.
+                If Math.Abs(nextRadius) < 0.0001 Then
+                    nextRadius = 1.0E+20
+                End If
+                If Math.Abs(startRadius) < 0.0001 Then
+                    startRadius = 1.0E+20
+                End If
+                ' if radii the samme just call it curve!!
+                If FNEquals(nextRadius, startRadius) Then
+                    eleType = 1
+                    GoTo Start
+                End If
+                'if the segment has zero length then just return an element with zero length.
+                If FNEquals(Length, 0) Then
+                    radius = 0
+                    rl = 0
+                    BrgOrigin = 0
+                    eastOrigin = X1
+                    northOrigin = Y1
+                    ChOrigin = StartCh
+                    Exit Sub
+                End If
+
+                'First work out change of centre
+                startCentreChanged = (-Length * startRadius) / (startRadius - nextRadius)
+                nextCentreChanged = startCentreChanged + Length  ' This can be negative
+
+                If startCentreChanged <> 0 Then
+                    rl = Math.Abs(startCentreChanged * nextRadius)
+                Else
+                    rl = Math.Abs(nextCentreChanged * startRadius)
+                End If
+
+                'Work out X&Y for shift/offset between original start and new start
+                Dim t4 As Double, t3 As Double, t2 As Double
+
+                ' t4 is the four-term series for the offset at the end point using nextRadius, and
+                ' t3 is the offset at the start point using startRadius. Their difference sets how
+                ' far the chord turns from the origin tangent.
+                t4 = startCentreChanged * startCentreChanged / (6 * nextRadius) - startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged / (336 * nextRadius * nextRadius * nextRadius) + startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged / (42240 * nextRadius * nextRadius * nextRadius * nextRadius * nextRadius) - startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged / (9676800 * nextRadius * nextRadius * nextRadius * nextRadius * nextRadius * nextRadius * nextRadius)
+                t3 = nextCentreChanged * nextCentreChanged / (6 * startRadius) - nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged / (336 * startRadius * startRadius * startRadius) + nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged / (42240 * startRadius * startRadius * startRadius * startRadius * startRadius) - nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged / (9676800 * startRadius * startRadius * startRadius * startRadius * startRadius * startRadius * startRadius)
+                t2 = t4 - t3
+                RPC2(X1, Y1, X2, Y2, tmpBearing, tmpX)
+                ' The chord must be non-zero and at least |t2|, or Asin returns NaN and every
+                ' output below inherits it.
+                AA = Math.Asin(t2 / tmpX)
+                BrgOrigin = tmpBearing - AA
+
+                t2 = startCentreChanged - Math.Pow(startCentreChanged, 3) / (40 * Math.Pow(nextRadius, 2)) + Math.Pow(startCentreChanged, 5) / (3456 * Math.Pow(nextRadius, 4)) - Math.Pow(startCentreChanged, 7) / (599040 * Math.Pow(nextRadius, 6))
+                t3 = Math.Pow(startCentreChanged, 2) / (6 * nextRadius) - Math.Pow(startCentreChanged, 4) / (336 * Math.Pow(nextRadius, 3)) + Math.Pow(startCentreChanged, 6) / (42240 * Math.Pow(nextRadius, 5)) - Math.Pow(startCentreChanged, 8) / (9676800 * Math.Pow(nextRadius, 7))
+
+                ' These four names hold the east and north parts of the along-tangent distance t2
+                ' and the offset t3. They are not lengths or an angle.
+                xLength = Math.Sin(BrgOrigin) * t2
+                Length2 = Math.Cos(BrgOrigin) * t2
+                yLength = Math.Cos(BrgOrigin) * t3
+                angle = Math.Sin(BrgOrigin) * t3
+
+                ' The origin is reached by stepping back from the end point X2,Y2. A negative
+                ' startCentreChanged makes t2 point against the bearing.
+                eastOrigin = X2 + xLength - yLength
+                northOrigin = Y2 + Length2 + angle
+
+                radius = startRadius
+
+                ' Turns the 1e20 radius of a straight end back into 0 for the file.
+                If Math.Abs(radius) > 100000000 Then radius = 0
+                ' For a curve to straight with R=200, L=100, startCentreChanged is about 0, so the
+                ' origin lands at StartCh + 100, the element end.
+                ChOrigin = StartCh + startCentreChanged + Length
+            ' An unknown eleType leaves every ByRef output unchanged.
+            Case Else
+        End Select
+    End Sub
+
+#End Region
+
+
+#Region "SO Section Pick"
+
+    Private secCoordX() As Double, secCoordY() As Double
+    Private numSex As Short
+    Private SOsecCoordX() As Double, SOsecCoordY() As Double
+    Private numSOSex As Short
+    Private SOLongSecX() As Double
+    Private SOLongSecY() As Double, SOLongSecZ() As Double, SONumLongSecPts As Integer
+    Private SecColour, SOSecColour As Integer
+    Private SightX() As Double, SightY() As Double, NumberOfSightPts As Integer
+    Private sectionMode As Single
+
+    Private AbsMinX As Double, AbsMinY As Double, AbsMaxX As Double, AbsMaxY As Double
+    Private SecDips() As Double
+    Private CurMinX As Double, CurMaxX As Double, CurMinY As Double, CurMaxY As Double
+    Private Zooming As Boolean
+    Private secStartX As Double, secStartY As Double
+    Private secEndX As Double, secEndY As Double
+    Public Const NO_SCALE_FAC As Short = 0
+    Public Const OBS_SCALE_FAC As Short = 1
+    Public Const STRING_SCALE_FAC As Short = 2
+
+    Public StringScaleFactor As Double
+#End Region
+
+End Module
