@@ -1,0 +1,112 @@
+Imports System.Reflection
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.Civil.ApplicationServices
+Imports Autodesk.Civil.DatabaseServices
+Imports LorleNo.LorleNo
+
+Public Class ExportAlignmentsTests
+
+    Private Const QuarterArc = 257.0796327
+
+    <Fact>
+    Public Sub WritesEachPickedAlignmentIntoTheCurrentJob()
+        Dim work = Fresh()
+        Directory.CreateDirectory(Path.Combine(work, "Job B", "Alignment Strings"))
+        WriteIni("[JOBS]", "Job A=" & work & "/Job A", "Job B=" & work & "/Job B", "[WHEN LAST SEEN]", "CONTRACT=Job B")
+
+        RunCommand("ALIGNMENT Road 1" & vbLf & "ENTITY" & vbLf & "ARC 100 257.0796327 0 100 100 200 100 CW" & vbLf &
+                   "ENTITY" & vbLf & "LINE 0 100 0 0 0 100" & vbLf &
+                   "PROFILE Design" & vbLf & "TANGENT 0 10 100 11" & vbLf & "TANGENT 100 11 257.0796327 9.4292" & vbLf &
+                   "ALIGNMENT Road 2" & vbLf & "ENTITY" & vbLf & "LINE 0 50 0 0 50 0",
+                   "BELMETOExportAlignments",
+                   Pick("OK", 0, 1), Pick("OK", 0), Sub(f) Press(f, "OK"), Type("Road1", "OK"), Type("Road2", "OK"))
+
+        Dim lines = File.ReadAllLines(Path.Combine(work, "Job B", "Alignment Strings", "Road1", "Road1.NST"))
+        Assert.Equal({"FORMAT - BELMETO NEW STRING FILE VERSION 1.0", " ", "[HORIZONTAL ALIGNMENT]"}, lines.Take(3))
+        AssertRow(lines(4), 0, 0, 0, 0, 0, 0, 0)
+        AssertRow(lines(5), 100, 100, 0, 100, 0, 100, 0)
+        AssertRow(lines(6), QuarterArc, QuarterArc, 100, 200, Math.PI / 2, 0, 0)
+        Assert.Equal("[LEFT VERTICAL ALIGNMENT]", lines(7))
+        AssertRow(lines(8), 0, 10, 0)
+        AssertRow(lines(9), 100, 11, 0)
+        AssertRow(lines(10), QuarterArc, 9.4292, 0)
+        Assert.Equal(11, lines.Length)
+        lines = File.ReadAllLines(Path.Combine(work, "Job B", "Alignment Strings", "Road2", "Road2.NST"))
+        AssertRow(lines(5), 50, 50, 50, 0, Math.PI / 2, 0, 0)
+        Assert.Equal(6, lines.Length)
+    End Sub
+
+    <Fact>
+    Public Sub CoordsToGeometryGivesEachElementInOriginForm()
+        Dim chOrigin, east, north, bearing, radius, rl As Double
+        ' A straight keeps its start, with the bearing to its end.
+        coordsToGeometry(0, 0, 0, 3, 4, 10, 0, 0, 0, chOrigin, east, north, bearing, radius, rl)
+        AssertNumbers({10, 0, 0, Math.Atan(0.75), 0, 0}, {chOrigin, east, north, bearing, radius, rl})
+        ' A clockwise quarter circle of radius 100 starts heading north; counter-clockwise, the radius is negative.
+        coordsToGeometry(1, 0, 100, 100, 200, 100, 100, 0, 0, chOrigin, east, north, bearing, radius, rl)
+        AssertNumbers({100, 0, 100, 0, 100, 0}, {chOrigin, east, north, bearing, radius, rl})
+        coordsToGeometry(1, 0, 100, -100, 200, 100, -100, 0, 0, chOrigin, east, north, bearing, radius, rl)
+        AssertNumbers({100, 0, 100, 2 * Math.PI, -100, 0}, {chOrigin, east, north, bearing, radius, rl})
+        ' A chord longer than the diameter is written as a straight along the chord.
+        coordsToGeometry(1, 0, 0, 30, 0, 5, 10, 0, 0, chOrigin, east, north, bearing, radius, rl)
+        AssertNumbers({5, 0, 0, Math.PI / 2, 0, 0}, {chOrigin, east, north, bearing, radius, rl})
+        ' A transition from a straight into radius 200 over 40 has its origin at its start, heading east.
+        coordsToGeometry(2, 1100, 2000, 1139.960018514329, 1998.667618745471, 100, 0, 200, 40, chOrigin, east, north, bearing, radius, rl)
+        AssertNumbers({100, 1100, 2000, Math.PI / 2, 0, 8000}, {chOrigin, east, north, bearing, radius, rl})
+        ' A transition of no length is written as a zero element at its start.
+        coordsToGeometry(2, 7, 8, 7, 8, 50, 0, 200, 0, chOrigin, east, north, bearing, radius, rl)
+        AssertNumbers({50, 7, 8, 0, 0, 0}, {chOrigin, east, north, bearing, radius, rl})
+    End Sub
+
+    <Fact>
+    Public Sub RPC2GivesBearingsClockwiseFromNorthInEachQuadrant()
+        Dim bearing, dist As Double
+        For Each c In {({1.0, 1.0, Math.PI / 4}), ({1.0, -1.0, 3 * Math.PI / 4}), ({-1.0, -1.0, 5 * Math.PI / 4}),
+                       ({-1.0, 1.0, 7 * Math.PI / 4}), ({2.0, 0.0, Math.PI / 2}), ({-2.0, 0.0, 3 * Math.PI / 2})}
+            RPC2(10, 20, 10 + c(0), 20 + c(1), bearing, dist)
+            Assert.Equal(c(2), bearing, 9)
+            Assert.Equal(Math.Sqrt(c(0) ^ 2 + c(1) ^ 2), dist, 9)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SortByStationMovesEveryRowInStep()
+        Dim types = {0, 2, 1, 0, 1, 2}
+        Dim ch(4, 5) As Double
+        Dim stations = {0, 300, 100, 200, 0, 50}
+        For i = 1 To 5
+            ch(0, i) = stations(i)
+        Next
+        Dim e = {0.0, 3, 1, 2, 0, 0.5}, n = {0.0, -3, -1, -2, 0, -0.5}, rad = {0.0, 30, 10, 20, 0, 5}, len = {0.0, 3, 1, 2, 0, 0.5}
+        GetType(BELMETO_Main).GetMethod("QSortAlignment", BindingFlags.NonPublic Or BindingFlags.Instance).
+            Invoke(New BELMETO_Main, {types, ch, e, n, rad, len, 1L, 5L})
+        Assert.Equal({0.0, 50, 100, 200, 300}, Enumerable.Range(1, 5).Select(Function(i) ch(0, i)))
+        Assert.Equal({0.0, 0.5, 1, 2, 3}, e.Skip(1))
+        Assert.Equal({0.0, -0.5, -1, -2, -3}, n.Skip(1))
+        Assert.Equal({0.0, 5, 10, 20, 30}, rad.Skip(1))
+        Assert.Equal({0.0, 0.5, 1, 2, 3}, len.Skip(1))
+        Assert.Equal({1, 2, 1, 0, 2}, types.Skip(1))
+    End Sub
+
+    <Fact>
+    Public Sub ProfileRowsAreSortedByStationAndCloseAtTheEndingElevation()
+        Dim file = Path.GetTempFileName()
+        IO.File.WriteAllLines(file, {"ALIGNMENT A", "ENTITY", "LINE 0 400 0 0 0 400", "PROFILE P",
+                                     "PARABOLA 300 11 100 -0.01 0.02", "TANGENT 0 10 120 11.2", "CIRCULAR 150 11.5 60 3000 0.01 -0.01"})
+        HostProgram.OpenDrawing(file)
+        Dim alg As Alignment = CivilApplication.ActiveDocument.GetAlignmentIds()(0).GetObject(OpenMode.ForRead)
+        Dim prof = alg.GetProfileIds()(0).GetObject(OpenMode.ForRead)
+        GetType(BELMETO_Main).GetMethod("createBELMETOAlignemnt", BindingFlags.NonPublic Or BindingFlags.Instance).
+            Invoke(New BELMETO_Main, {alg, prof, True})
+
+        Assert.Equal(5, Numvert(0))
+        ' The circular curve's ends lie half its length either side of the PVI, along its grades.
+        Dim tangentLength = 3000 * Math.Tan(0.01)
+        Dim rows = {({0.0, 10, 0}), ({120, 11.5 - Math.Sin(0.01) * tangentLength, LevRadius(0, 2)}),
+                    ({180, 11.5 - Math.Sin(0.01) * tangentLength, 0}), ({300, 11, 100 / 0.03}), ({400, 11.5, 0})}
+        For i = 1 To 5
+            AssertNumbers(rows(i - 1), {LevChs(0, i), Level(0, i), LevRadius(0, i)})
+        Next
+    End Sub
+
+End Class
