@@ -14,7 +14,7 @@ Public Class ExportAlignmentsTests
         Directory.CreateDirectory(Path.Combine(work, "Job B", "Alignment Strings"))
         WriteIni("[JOBS]", "Job A=" & work & "/Job A", "Job B=" & work & "/Job B", "[WHEN LAST SEEN]", "CONTRACT=Job B")
 
-        RunCommand("ALIGNMENT Road 1" & vbLf & "ENTITY" & vbLf & "ARC 100 257.0796327 0 100 100 200 100 CW" & vbLf &
+        RunCommand("ALIGNMENT Road 1" & vbLf & "ENTITY" & vbLf & "ARC 100 257.0796327 0 100 -100 200 100 CCW" & vbLf &
                    "ENTITY" & vbLf & "LINE 0 100 0 0 0 100" & vbLf &
                    "PROFILE Design" & vbLf & "TANGENT 0 10 100 11" & vbLf & "TANGENT 100 11 257.0796327 9.4292" & vbLf &
                    "ALIGNMENT Road 2" & vbLf & "ENTITY" & vbLf & "LINE 0 50 0 0 50 0",
@@ -24,8 +24,8 @@ Public Class ExportAlignmentsTests
         Dim lines = File.ReadAllLines(Path.Combine(work, "Job B", "Alignment Strings", "Road1", "Road1.NST"))
         Assert.Equal({"FORMAT - BELMETO NEW STRING FILE VERSION 1.0", " ", "[HORIZONTAL ALIGNMENT]"}, lines.Take(3))
         AssertRow(lines(4), 0, 0, 0, 0, 0, 0, 0)
-        AssertRow(lines(5), 100, 100, 0, 100, 0, 100, 0)
-        AssertRow(lines(6), QuarterArc, QuarterArc, 100, 200, Math.PI / 2, 0, 0)
+        AssertRow(lines(5), 100, 100, 0, 100, 2 * Math.PI, -100, 0)
+        AssertRow(lines(6), QuarterArc, QuarterArc, -100, 200, Math.PI / 2, 0, 0)
         Assert.Equal("[LEFT VERTICAL ALIGNMENT]", lines(7))
         AssertRow(lines(8), 0, 10, 0)
         AssertRow(lines(9), 100, 11, 0)
