@@ -37,6 +37,28 @@ Public Class ExportAlignmentsTests
     End Sub
 
     <Fact>
+    Public Sub StringPathIsThePickedJobsAlignmentStringsFolderOrElseTheJobFolder()
+        Dim work = Fresh()
+        Directory.CreateDirectory(Path.Combine(work, "A"))
+        Directory.CreateDirectory(Path.Combine(work, "B", "Alignment Strings"))
+        WriteIni("[Jobs]", "A=" & work & "/A", "=" & work & "/Nameless", "Empty=", "B=" & work & "/B", "Gone=" & work & "/Gone",
+                 "[WHEN LAST SEEN]", "Contract=B")
+        Dim found = ""
+        Answer(Sub() found = GetStringPath(),
+               Sub(f)
+                   Dim list = Find(Of ListBox)(f).Single()
+                   Assert.Equal({"A", "B", "Gone"}, list.Items.Cast(Of String)())
+                   Assert.Equal(1, list.SelectedIndex)
+                   Press(f, "OK")
+               End Sub)
+        Assert.Equal(work & "/B/Alignment Strings", found.Replace("\", "/"))
+        Answer(Sub() found = GetStringPath(), Pick("OK", 0))
+        Assert.Equal(work & "/A", found)
+        Answer(Sub() found = GetStringPath(), Pick("OK", 2))
+        Assert.Equal("", found)
+    End Sub
+
+    <Fact>
     Public Sub CoordsToGeometryGivesEachElementInOriginForm()
         Dim chOrigin, east, north, bearing, radius, rl As Double
         ' A straight keeps its start, with the bearing to its end.
