@@ -116,6 +116,7 @@ Public Class ExportAlignmentsTests
         IO.File.WriteAllLines(file, {"ALIGNMENT A", "ENTITY", "LINE 0 400 0 0 0 400", "PROFILE P",
                                      "PARABOLA 300 11 100 -0.01 0.02", "TANGENT 0 10 120 11.2", "CIRCULAR 150 11.5 60 3000 0.01 -0.01"})
         HostProgram.OpenDrawing(file)
+        IO.File.Delete(file)
         Dim alg As Alignment = CivilApplication.ActiveDocument.GetAlignmentIds()(0).GetObject(OpenMode.ForRead)
         Dim prof = alg.GetProfileIds()(0).GetObject(OpenMode.ForRead)
         GetType(BELMETO_Main).GetMethod("createBELMETOAlignemnt", BindingFlags.NonPublic Or BindingFlags.Instance).

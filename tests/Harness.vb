@@ -37,6 +37,7 @@ Friend Module Harness
         Dim file = Path.GetTempFileName()
         IO.File.WriteAllText(file, drawing)
         HostProgram.OpenDrawing(file)
+        IO.File.Delete(file)
         HostProgram.LoadPlugin(GetType(Global.LorleNo.LorleNo.BELMETO_Main).Assembly)
         Answer(Sub() HostProgram.RunLine(command), dialogs)
     End Sub
