@@ -111,9 +111,11 @@ Public Class ExportAlignmentsTests
     End Sub
 
     <Fact>
-    Public Sub ProfileRowsAreSortedByStationAndCloseAtTheEndingElevation()
+    Public Sub RowsComeFromTheSubEntitiesAndProfileEntitiesInStationOrder()
         Dim file = Path.GetTempFileName()
-        IO.File.WriteAllLines(file, {"ALIGNMENT A", "ENTITY", "LINE 0 400 0 0 0 400", "PROFILE P",
+        IO.File.WriteAllLines(file, {"ALIGNMENT A", "ENTITY", "SPIRAL 100 140 1100 2000 1139.960018514329 1998.667618745471 Infinity 40",
+                                     "ARC 140 200 1139.960018514329 1998.667618745471 1197.8770036472365 1983.878984490304 200 CW",
+                                     "ENTITY", "LINE 0 100 1000 2000 1100 2000", "PROFILE P",
                                      "PARABOLA 300 11 100 -0.01 0.02", "TANGENT 0 10 120 11.2", "CIRCULAR 150 11.5 60 3000 0.01 -0.01"})
         HostProgram.OpenDrawing(file)
         IO.File.Delete(file)
@@ -122,6 +124,10 @@ Public Class ExportAlignmentsTests
         GetType(BELMETO_Main).GetMethod("createBELMETOAlignemnt", BindingFlags.NonPublic Or BindingFlags.Instance).
             Invoke(New BELMETO_Main, {alg, prof, True})
 
+        ' A spiral leaving a straight has an infinite in-radius, written as 0: its origin is its start.
+        Assert.Equal(4, NumHoriz(0))
+        AssertNumbers({0, 100, 140, 200}, Enumerable.Range(1, 4).Select(Function(i) ChStart(0, i)))
+        AssertNumbers({100, 1100, 2000, Math.PI / 2, 0, 8000}, {ChOrigin(0, 2), EastOrigin(0, 2), NorthOrigin(0, 2), BrgOrigin(0, 2), radius(0, 2), RL(0, 2)})
         Assert.Equal(5, Numvert(0))
         ' The circular curve's ends lie half its length either side of the PVI, along its grades.
         Dim tangentLength = 3000 * Math.Tan(0.01)
