@@ -16,6 +16,11 @@ Friend Module Harness
 
     Friend ReadOnly Home As String = My.Computer.FileSystem.SpecialDirectories.MyDocuments
 
+    ''' <summary>Loads the plug-in once, as the host does at its start.</summary>
+    Sub New()
+        HostProgram.LoadPlugin(GetType(Global.LorleNo.LorleNo.BELMETO_Main).Assembly)
+    End Sub
+
     ''' <summary>Starts a test afresh: no BELMETO Surveys folder, no job picked earlier.</summary>
     Friend Function Fresh() As String
         If Not Home.StartsWith(Path.GetTempPath()) Then Throw New XunitException("Run the tests with HOME in a temporary folder.")
@@ -32,13 +37,12 @@ Friend Module Harness
         File.WriteAllLines(Path.Combine(Home, "BELMETO Surveys", "belmeto.ini"), lines)
     End Sub
 
-    ''' <summary>Opens the drawing given by its lines, loads the plug-in and types the command.</summary>
+    ''' <summary>Opens the drawing given by its lines and types the command.</summary>
     Friend Sub RunCommand(drawing As String, command As String, ParamArray dialogs() As Action(Of Form))
         Dim file = Path.GetTempFileName()
         IO.File.WriteAllText(file, drawing)
         HostProgram.OpenDrawing(file)
         IO.File.Delete(file)
-        HostProgram.LoadPlugin(GetType(Global.LorleNo.LorleNo.BELMETO_Main).Assembly)
         Answer(Sub() HostProgram.RunLine(command), dialogs)
     End Sub
 
