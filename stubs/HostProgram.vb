@@ -27,6 +27,8 @@ Public Module HostProgram
             Catch ex As TargetInvocationException
                 Console.WriteLine("Error: " & ex.InnerException.Message)
             End Try
+            ' Lets the hiding of the command's closed dialogs reach the screen before the prompt waits.
+            System.Windows.Forms.Application.DoEvents()
         Loop
     End Sub
 
