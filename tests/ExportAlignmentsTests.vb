@@ -112,13 +112,10 @@ Public Class ExportAlignmentsTests
 
     <Fact>
     Public Sub RowsComeFromTheSubEntitiesAndProfileEntitiesInStationOrder()
-        Dim file = Path.GetTempFileName()
-        IO.File.WriteAllLines(file, {"ALIGNMENT A", "ENTITY", "SPIRAL 100 140 1100 2000 1139.960018514329 1998.667618745471 Infinity 40",
-                                     "ARC 140 200 1139.960018514329 1998.667618745471 1197.8770036472365 1983.878984490304 200 CW",
-                                     "ENTITY", "LINE 0 100 1000 2000 1100 2000", "PROFILE P",
-                                     "PARABOLA 300 11 100 -0.01 0.02", "TANGENT 0 10 120 11.2", "CIRCULAR 150 11.5 60 3000 0.01 -0.01"})
-        HostProgram.OpenDrawing(file)
-        IO.File.Delete(file)
+        Open(String.Join(vbLf, {"ALIGNMENT A", "ENTITY", "SPIRAL 100 140 1100 2000 1139.960018514329 1998.667618745471 Infinity 40",
+                                "ARC 140 200 1139.960018514329 1998.667618745471 1197.8770036472365 1983.878984490304 200 CW",
+                                "ENTITY", "LINE 0 100 1000 2000 1100 2000", "PROFILE P",
+                                "PARABOLA 300 11 100 -0.01 0.02", "TANGENT 0 10 120 11.2", "CIRCULAR 150 11.5 60 3000 0.01 -0.01"}))
         Dim alg As Alignment = CivilApplication.ActiveDocument.GetAlignmentIds()(0).GetObject(OpenMode.ForRead)
         Dim prof = alg.GetProfileIds()(0).GetObject(OpenMode.ForRead)
         GetType(BELMETO_Main).GetMethod("createBELMETOAlignemnt", BindingFlags.NonPublic Or BindingFlags.Instance).

@@ -37,12 +37,17 @@ Friend Module Harness
         File.WriteAllLines(Path.Combine(Home, "BELMETO Surveys", "belmeto.ini"), lines)
     End Sub
 
-    ''' <summary>Opens the drawing given by its lines and types the command.</summary>
-    Friend Sub RunCommand(drawing As String, command As String, ParamArray dialogs() As Action(Of Form))
+    ''' <summary>Opens the drawing given by its lines, through a drawing file as the host program does.</summary>
+    Friend Sub Open(drawing As String)
         Dim file = Path.GetTempFileName()
         IO.File.WriteAllText(file, drawing)
         HostProgram.OpenDrawing(file)
         IO.File.Delete(file)
+    End Sub
+
+    ''' <summary>Opens the drawing given by its lines and types the command.</summary>
+    Friend Sub RunCommand(drawing As String, command As String, ParamArray dialogs() As Action(Of Form))
+        Open(drawing)
         Answer(Sub() HostProgram.RunLine(command), dialogs)
     End Sub
 
