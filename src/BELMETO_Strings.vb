@@ -181,15 +181,15 @@ Module BELMETO_Strings
                 sw.WriteLine(";CH START     CH ORIGIN     EASTING       NORTHING      BEARING       RADIUS        RL")
                 ' One line per element, in the header's column order. Index 0 is never written.
                 For c = 1 To NumHoriz(stringnum)
-                    LineString = ChStart(stringnum, c).ToString & "," & ChOrigin(stringnum, c).ToString & "," & EastOrigin(stringnum, c).ToString & "," & NorthOrigin(stringnum, c) & "," & BrgOrigin(stringnum, c) & "," & radius(stringnum, c) & "," & RL(stringnum, c)
+                    LineString = ChStart(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & ChOrigin(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & EastOrigin(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & NorthOrigin(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & BrgOrigin(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & radius(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & RL(stringnum, c).ToString(CultureInfo.InvariantCulture)
                     sw.WriteLine(LineString)
                 Next
                 'write out Vertical Alignment Data
-                If Numvert(0) > 0 Then
+                If Numvert(stringnum) > 0 Then
                     sw.WriteLine("[LEFT VERTICAL ALIGNMENT]")
-                    For c = 1 To Numvert(0)
+                    For c = 1 To Numvert(stringnum)
                         'LevChs, Level, LevRadius
-                        sw.WriteLine(LevChs(0, c).ToString & " , " & Level(0, c).ToString & "," & LevRadius(0, c))
+                        sw.WriteLine(LevChs(stringnum, c).ToString(CultureInfo.InvariantCulture) & " , " & Level(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & LevRadius(stringnum, c).ToString(CultureInfo.InvariantCulture))
                     Next
                 End If
 
@@ -266,9 +266,9 @@ Start:
                 If Math.Abs(startRadius) < 0.0001 Then
                     startRadius = 1.0E+20
                 End If
-                ' if radii the samme just call it curve!!
+                ' if radii the samme just call it curve!! (a straight when both are zero)
                 If FNEquals(nextRadius, startRadius) Then
-                    eleType = 1
+                    eleType = If(Math.Abs(startRadius) > 100000000, 0, 1)
                     GoTo Start
                 End If
                 'if the segment has zero length then just return an element with zero length.

@@ -27,7 +27,7 @@ Module FindPaths
         'Check the Documents directory first for an BELMETO directory
         If Directory.Exists(BELMETOIniPath) = False Then
             'look for an belmeto directory under ProgramData
-            BELMETOIniPath = My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\BELMETO Surveys"
+            BELMETOIniPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\BELMETO Surveys"
         End If
         ' ProgramData is tried only when the Documents folder is missing, not when that folder
         ' exists without belmeto.ini.
@@ -80,6 +80,7 @@ Module FindPaths
             End If
 
         End If
+        projsel.Dispose()
 
         Try
 
@@ -212,7 +213,7 @@ Module FindPaths
         'Check the Documents directory first for an BELMETO directory
         If Directory.Exists(BELMETOIniPath) = False Then
             'look for an belmeto directory under ProgramData
-            BELMETOIniPath = My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\BELMETO Surveys"
+            BELMETOIniPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\BELMETO Surveys"
         End If
         If Directory.Exists(BELMETOIniPath) AndAlso _
             File.Exists(BELMETOIniPath & "\belmeto.ini") Then
@@ -242,8 +243,8 @@ Module FindPaths
                     .ShowDialog()
                     If .OK Then
                         selection = .projectList.SelectedIndex + 1
-                        LastProject = Jobs(selection)
                         If selection > 0 And selection <= NUMJOBS Then
+                            LastProject = Jobs(selection)
                             CoordDirectory = GetCoordDirFromPath(Paths(selection), Jobs(selection))
                             ' GetCoordDirFromPath can return the bare job path, so this check is
                             ' what turns a missing folder into an empty string.
@@ -258,6 +259,7 @@ Module FindPaths
             End If
 
         End If
+        projsel.Dispose()
 
         Return CoordDirectory
 

@@ -117,7 +117,7 @@ Module Globals
                                 ' Example line: 3,"ROAD/ST",100.5,200.25,10, with a trailing
                                 ' comma.
                                 curline = i.ToString & ",""" & codes(i) & """," & _
-                                    x(i).ToString & "," & y(i).ToString & "," & z(i).ToString & ","
+                                    x(i).ToString(CultureInfo.InvariantCulture) & "," & y(i).ToString(CultureInfo.InvariantCulture) & "," & z(i).ToString(CultureInfo.InvariantCulture) & ","
                                 outputString = curline
                                 .WriteLine(outputString)
 

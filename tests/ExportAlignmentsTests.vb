@@ -37,6 +37,29 @@ Public Class ExportAlignmentsTests
     End Sub
 
     <Fact>
+    Public Sub WritesDecimalPointsUnderACommaCulture()
+        Dim work = Fresh()
+        InCommaCulture(Sub() RunCommand("ALIGNMENT R" & vbLf & "ENTITY" & vbLf & "LINE 0 2.5 0 0 1.5 2" & vbLf & "PROFILE P" & vbLf & "TANGENT 0 10.5 2.5 11",
+                                        "BELMETOExportAlignments", Pick("OK", 0), Pick("OK", 0), Type(Path.Combine(work, "r.nst"), "Save")))
+        Dim lines = File.ReadAllLines(Path.Combine(work, "r.nst"))
+        AssertRow(lines(4), 0, 0, 0, 0, Math.Atan(0.75), 0, 0)
+        AssertRow(lines(5), 2.5, 2.5, 1.5, 2, Math.PI / 2, 0, 0)
+        AssertRow(lines(7), 0, 10.5, 0)
+        AssertRow(lines(8), 2.5, 11, 0)
+    End Sub
+
+    <Fact>
+    Public Sub WritesAnAlignmentOfMoreThanAHundredElements()
+        Dim work = Fresh()
+        RunCommand("ALIGNMENT Long" & vbLf & "ENTITY" & String.Concat(Enumerable.Range(0, 120).Select(Function(i) $"{vbLf}LINE {i * 10} {i * 10 + 10} 0 {i * 10} 0 {i * 10 + 10}")),
+                   "BELMETOExportAlignments", Pick("OK", 0), Type(Path.Combine(work, "long.nst"), "Save"))
+        Dim lines = File.ReadAllLines(Path.Combine(work, "long.nst"))
+        Assert.Equal(4 + 121, lines.Length)
+        AssertRow(lines(123), 1190, 1190, 0, 1190, 0, 0, 0)
+        AssertRow(lines(124), 1200, 1200, 0, 1200, Math.PI / 2, 0, 0)
+    End Sub
+
+    <Fact>
     Public Sub StringPathIsThePickedJobsAlignmentStringsFolderOrElseTheJobFolder()
         Dim work = Fresh()
         Directory.CreateDirectory(Path.Combine(work, "A"))
@@ -126,9 +149,10 @@ Public Class ExportAlignmentsTests
         AssertNumbers({0, 100, 140, 200}, Enumerable.Range(1, 4).Select(Function(i) ChStart(0, i)))
         AssertNumbers({100, 1100, 2000, Math.PI / 2, 0, 8000}, {ChOrigin(0, 2), EastOrigin(0, 2), NorthOrigin(0, 2), BrgOrigin(0, 2), radius(0, 2), RL(0, 2)})
         Assert.Equal(5, Numvert(0))
-        ' The circular curve's ends lie half its length either side of the PVI, along its grades.
+        ' The circular curve's ends lie half its length either side of the PVI, along its grades; its
+        ' start row has its radius, negative for a crest.
         Dim tangentLength = 3000 * Math.Tan(0.01)
-        Dim rows = {({0.0, 10, 0}), ({120, 11.5 - Math.Sin(0.01) * tangentLength, LevRadius(0, 2)}),
+        Dim rows = {({0.0, 10, 0}), ({120, 11.5 - Math.Sin(0.01) * tangentLength, -3000}),
                     ({180, 11.5 - Math.Sin(0.01) * tangentLength, 0}), ({300, 11, 100 / 0.03}), ({400, 11.5, 0})}
         For i = 1 To 5
             AssertNumbers(rows(i - 1), {LevChs(0, i), Level(0, i), LevRadius(0, i)})

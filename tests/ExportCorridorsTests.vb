@@ -27,6 +27,14 @@ Public Class ExportCorridorsTests
     End Sub
 
     <Fact>
+    Public Sub WritesDecimalPointsUnderACommaCulture()
+        Dim work = Fresh()
+        InCommaCulture(Sub() RunCommand("CORRIDOR C" & vbLf & "BASELINE" & vbLf & "FEATURELINES" & vbLf & "FEATURELINE Crown" & vbLf & "POINT 1000.5 2000.25 50.1",
+                                        "BELMETOExportCorridors", Pick("OK", 0), Sub(f) Press(f, "OK"), Type(Path.Combine(work, "g.gpf"), "Save")))
+        Assert.Equal({";BELMETO GROUND PLOT FILE VERSION 2", "1,""Crown/ST"",1000.5,2000.25,50.1,"}, File.ReadAllLines(Path.Combine(work, "g.gpf")))
+    End Sub
+
+    <Fact>
     Public Sub AllNoneAndInvertSetEveryLineBox()
         Using selector As New LineSelector
             selector.linesList.Items.AddRange({"A", "B", "C"})

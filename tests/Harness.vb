@@ -120,6 +120,17 @@ Friend Module Harness
         Return children.OfType(Of T)().Concat(children.SelectMany(Function(c) Find(Of T)(c)))
     End Function
 
+    ''' <summary>Runs the code with a decimal comma in the current culture.</summary>
+    Friend Sub InCommaCulture(code As Action)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            code()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     ''' <summary>Checks a comma-separated row of numbers, to six decimals.</summary>
     Friend Sub AssertRow(line As String, ParamArray expected() As Double)
         AssertNumbers(expected, line.Split(","c).Select(Function(v) Double.Parse(v)))

@@ -26,6 +26,7 @@ Public Class BELMETO_Main
         Dim orient As String
         Dim objId As ObjectId
         Dim UW As Boolean = False
+        Dim tr As Transaction
 
 
         Try
@@ -35,9 +36,10 @@ Public Class BELMETO_Main
             Dim geoCount As Long
             Dim k As Long
             If corrColl.Count > 0 Then
-                Dim tr As Transaction = HostApplicationServices.WorkingDatabase.TransactionManager.StartTransaction
-                ' The cleanup after this Try resets and disposes the dialog only when this is set,
-                ' that is when corridors existed and the dialog was filled.
+                tr = HostApplicationServices.WorkingDatabase.TransactionManager.StartTransaction
+                ' The cleanup after this Try resets and disposes the dialog, and disposes the
+                ' transaction, only when this is set, that is when corridors existed and the dialog
+                ' was filled.
                 UW = True
                 ' The upper bound is Count, so one slot is spare. Each corridor sits at the same
                 ' position as its line in the list, which lets a selected index pick it back out
@@ -120,6 +122,7 @@ Public Class BELMETO_Main
             If UW = True Then
                 dlg.Cursor = Cursors.Default
                 dlg.Dispose()
+                tr.Dispose()
 
             End If
             corrArr = Nothing
@@ -131,7 +134,7 @@ Public Class BELMETO_Main
     <CommandMethod("BELMETOExportAlignments")> _
     Public Sub GetExportAlignments()
         Dim i As Integer
-        Dim dlg As New AlignmentDlg
+        Dim dlg As AlignmentDlg
         Dim dlgp As AlignmentDlg
         Dim al As Autodesk.AutoCAD.DatabaseServices.ObjectIdCollection
         Dim pl As Autodesk.AutoCAD.DatabaseServices.ObjectIdCollection
@@ -203,6 +206,7 @@ Public Class BELMETO_Main
                             If dlgp.OK = True Then
                                 includeprof = dlgp.stringList.SelectedIndex
                             End If
+                            dlgp.Dispose()
 
                         End If
                         If includeprof > -1 Then
@@ -251,8 +255,8 @@ Public Class BELMETO_Main
         Dim direction As Integer
         Dim geoCount As Integer
 
-        ' Rows are 1-based up to index 100, and the closing row takes one more, so these hold at
-        ' most 99 sub-entities.
+        ' Rows are 1-based, and the closing row takes one more; these and the global rows grow
+        ' below as sub-entities are added.
         Dim types(100) As Integer
 
         Dim northingOrigin(100) As Double
@@ -270,6 +274,10 @@ Public Class BELMETO_Main
         For Each vertEntity In alg.Entities
             For j = 0 To vertEntity.SubEntityCount - 1
                 NumHoriz(0) += 1
+                If NumHoriz(0) >= UBound(ChStart, 2) Then
+                    ReDim Preserve types(NumHoriz(0) + 10), northingOrigin(NumHoriz(0) + 10), eastingOrigin(NumHoriz(0) + 10), radiusOrigin(NumHoriz(0) + 10), geoLen(NumHoriz(0) + 10)
+                    ReDim Preserve ChStart(4, NumHoriz(0) + 10), ChOrigin(4, NumHoriz(0) + 10), EastOrigin(4, NumHoriz(0) + 10), NorthOrigin(4, NumHoriz(0) + 10), BrgOrigin(4, NumHoriz(0) + 10), radius(4, NumHoriz(0) + 10), RL(4, NumHoriz(0) + 10)
+                End If
                 Select Case vertEntity.Item(j).SubEntityType
                     Case AlignmentSubEntityType.Line
                         line = vertEntity.Item(j)
@@ -424,9 +432,11 @@ Public Class BELMETO_Main
                     vertCurveL = cir.Radius * (Math.Tan(deg))
                     ' A circular curve adds two rows, its start back along the grade in and its
                     ' end forward along the grade out, each half the curve length from the PVI
-                    ' station.
+                    ' station. The start row takes the radius, signed by the grade change as a
+                    ' parabola's is.
                     Level(0, Numvert(0)) = cir.PVIElevation - Math.Sin(slope1) * vertCurveL
                     LevChs(0, Numvert(0)) = cir.PVIStation - cir.Length / 2
+                    LevRadius(0, Numvert(0)) = Math.Sign(slope2 - slope1) * cir.Radius
                     Numvert(0) += 1
                     If Numvert(0) >= UBound(LevChs, 2) Then
                         ReDim Preserve LevChs(4, Numvert(0) + 10)
