@@ -82,21 +82,14 @@ Module FindPaths
         End If
         projsel.Dispose()
 
-        Try
-
-            GetStringPath = CoordDirectory
-        Catch ex As Exception
-
-            GetStringPath = CoordDirectory
-
-        End Try
+        Return CoordDirectory
 
     End Function
     ''' <summary>
     ''' Collects each Name=Path line under [JOBS] into jobs and paths from index 1, leaving index 0
     ''' unused. It sets currentjob from [WHEN LAST SEEN]. The arrays passed in are replaced.
     ''' </summary>
-    Private Sub GetJobsList(ByVal nrgpath As String, ByRef jobs() As String, ByRef paths() As String, ByRef numjobs As Integer, ByRef currentjob As String)
+    Private Sub GetJobsList(ByVal iniPath As String, ByRef jobs() As String, ByRef paths() As String, ByRef numjobs As Integer, ByRef currentjob As String)
 
         'This subroutien is working through the belmeto.ini file to find the current job name as
         'opposed to the background drawing name. The current job is job selected within the belmeto 
@@ -124,9 +117,9 @@ Module FindPaths
         ReDim paths(10)
         numjobs = 0
 
-        If nrgpath <> "" Then
-            If File.Exists(nrgpath) = True Then
-                Using inp As New StreamReader(nrgpath)
+        If iniPath <> "" Then
+            If File.Exists(iniPath) = True Then
+                Using inp As New StreamReader(iniPath)
                     ' ReadLine returns Nothing at end of file, and that Nothing still passes
                     ' through the body once before the loop ends.
                     Do While myline IsNot Nothing

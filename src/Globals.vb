@@ -3,7 +3,7 @@ Imports System.Math
 
 Module Globals
 
-    Public pi As Double = 3.141592653589793
+    Public pi As Double = Math.PI
     Public LastProject As String = ""
 
     ''' <summary>
@@ -12,11 +12,8 @@ Module Globals
     ''' </summary>
     Public Sub RPC2(ByVal Eocc As Double, ByVal Nocc As Double, ByVal er As Double, ByVal nr As Double, ByRef brg As Double, ByRef dist As Double)
 
-        Dim mono As Double = 1
         Dim east As Double
         Dim north As Double
-
-        If mono = 0.0 Then mono = 1
 
         'the bearingand distance to the point number J from point number I is calcaulted
         east = (er - Eocc)
@@ -35,7 +32,6 @@ Module Globals
             If (brg < 0) Then brg = brg + 2 * pi
         End If
         dist = Sqrt((east ^ 2) + (north ^ 2))
-        dist = dist / mono        'scale calculated bearing and distance
 
     End Sub
 
@@ -83,8 +79,7 @@ Module Globals
         linesToMiss.ShowDialog()
 
         ' Cancelling the line list ends here without asking for a job or file.
-        If Not linesToMiss.OK Then
-        Else
+        If linesToMiss.OK Then
 
             coordDir = GetCoordDirectory()
 
@@ -118,8 +113,7 @@ Module Globals
                                 ' comma.
                                 curline = i.ToString & ",""" & codes(i) & """," & _
                                     x(i).ToString(CultureInfo.InvariantCulture) & "," & y(i).ToString(CultureInfo.InvariantCulture) & "," & z(i).ToString(CultureInfo.InvariantCulture) & ","
-                                outputString = curline
-                                .WriteLine(outputString)
+                                .WriteLine(curline)
 
 
                             End If
