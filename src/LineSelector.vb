@@ -10,7 +10,7 @@ Partial Public Class LineSelector
         ' caller afterwards.
         Me.Hide()
     End Sub
-    Public ReadOnly Property OK
+    Public ReadOnly Property OK As Boolean
         Get
             'Function to return the state of the OK button.
             OK = OKED

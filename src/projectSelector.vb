@@ -9,7 +9,7 @@ Public Class projectSelector
 
     End Sub
 
-    Public ReadOnly Property OK As Object
+    Public ReadOnly Property OK As Boolean
         Get
             Return OKED
         End Get
