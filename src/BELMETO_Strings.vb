@@ -10,8 +10,7 @@ Module BELMETO_Strings
     Public ScaleFactor As Double = 1
     Public DontApplyScaleFactor As Short
     ''' <summary>
-    ''' The ReDim bounds in setupglobalarrays are literals 4, 50 and 100. Change them together with
-    ''' these constants.
+    ''' The bounds that setupglobalarrays gives the string arrays.
     ''' </summary>
     Public Const MaxNumberOfStrings As Short = 4
     Public Const MaxNumberOfStringElements As Short = 50
@@ -82,29 +81,29 @@ Module BELMETO_Strings
     ''' </summary>
     Public Sub setupglobalarrays()
         'Increase chs to maxpoints +1
-        ReDim NumHoriz(4), ChStart(4, 50), ChOrigin(4, 50), EastOrigin(4, 50), NorthOrigin(4, 50), BrgOrigin(4, 50), radius(4, 50), RL(4, 50)
-        ReDim Numvert(4), LevChs(4, 100), Level(4, 100), LevRadius(4, 100)
-        ReDim NumRVert(4), RLevChs(4, 100), RLevel(4, 100), RLevRadius(4, 100)
-        ReDim NumCross(4), CrossChs(4, 50), Cfl(4, 50), AlternateL(4, 50), Cfr(4, 50), AlternateR(4, 50), Super(4, 50)
-        ReDim NumWidth(4), WidthChs(4, 50), WidthL1(4, 50), WidthL2(4, 50), WidthR1(4, 50), WidthR2(4, 50)
-        ReDim NumLverge(4), VlChs(4, 50), VlWidth(4, 50), VlFOVdiff(4, 50), VlBOVdiff(4, 50), VlSlope(4, 50), Vldist(4, 50), VlAlternate(4, 50)
-        ReDim NumRverge(4), VrChs(4, 50), VrWidth(4, 50), VrFOVdiff(4, 50), VrBOVdiff(4, 50), VrSlope(4, 50), Vrdist(4, 50), VrAlternate(4, 50)
-        ReDim VertAlignCh(4, 50)
-        ReDim LVertAlignOffset(4, 50), LEdgeOffset(4, 50), RVertAlignOffset(4, 50), REdgeOffset(4, 50)
-        ReDim NumAlignChs(4), lowRail(4), LVertOffset(4, 50), RVertOffset(4, 50)
-        ReDim LBatterChs(4, 50), LVergeChs(4, 50), LCarrChs(4, 50), RCarrChs(4, 50), RVergeChs(4, 50), RBatterChs(4, 50)
-        ReDim LBatterXfall(4, 5, 50), RBatterXfall(4, 5, 50), LVergeXfall(4, 5, 50), RVergeXfall(4, 5, 50), LCarriageXfall(4, 5, 50), RCarriageXfall(4, 5, 50)
-        ReDim LBatterWidth(4, 5, 50), RBatterWidth(4, 5, 50), LVergeWidth(4, 5, 50), RVergeWidth(4, 5, 50), LCarriageWidth(4, 5, 50), RCarriageWidth(4, 5, 50)
-        ReDim NumLBatterChs(4), NumLVergeChs(4), NumLCarrChs(4), NumRBatterChs(4), NumRVergeChs(4), NumRCarrChs(4), LineFileForString(4)
-        ReDim LBatResoil(4, 5, 50), RBatResoil(4, 5, 50), LVrgResoil(4, 5, 50), RVrgResoil(4, 5, 50)
-        ReDim NumCtrVergeChs(4), CtrVergeChs(4, 50)
-        ReDim CtrVergeXfall(4, 5, 50), CtrVergeWidth(4, 5, 50), CtrVrgResoil(4, 5, 50)
-        ReDim alignmentOnlyRead(4), StringFileDateTimes(4)
+        ReDim NumHoriz(MaxNumberOfStrings), ChStart(MaxNumberOfStrings, MaxNumberOfStringElements), ChOrigin(MaxNumberOfStrings, MaxNumberOfStringElements), EastOrigin(MaxNumberOfStrings, MaxNumberOfStringElements), NorthOrigin(MaxNumberOfStrings, MaxNumberOfStringElements), BrgOrigin(MaxNumberOfStrings, MaxNumberOfStringElements), radius(MaxNumberOfStrings, MaxNumberOfStringElements), RL(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim Numvert(MaxNumberOfStrings), LevChs(MaxNumberOfStrings, MaxNumberOfVerticalElements), Level(MaxNumberOfStrings, MaxNumberOfVerticalElements), LevRadius(MaxNumberOfStrings, MaxNumberOfVerticalElements)
+        ReDim NumRVert(MaxNumberOfStrings), RLevChs(MaxNumberOfStrings, MaxNumberOfVerticalElements), RLevel(MaxNumberOfStrings, MaxNumberOfVerticalElements), RLevRadius(MaxNumberOfStrings, MaxNumberOfVerticalElements)
+        ReDim NumCross(MaxNumberOfStrings), CrossChs(MaxNumberOfStrings, MaxNumberOfStringElements), Cfl(MaxNumberOfStrings, MaxNumberOfStringElements), AlternateL(MaxNumberOfStrings, MaxNumberOfStringElements), Cfr(MaxNumberOfStrings, MaxNumberOfStringElements), AlternateR(MaxNumberOfStrings, MaxNumberOfStringElements), Super(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim NumWidth(MaxNumberOfStrings), WidthChs(MaxNumberOfStrings, MaxNumberOfStringElements), WidthL1(MaxNumberOfStrings, MaxNumberOfStringElements), WidthL2(MaxNumberOfStrings, MaxNumberOfStringElements), WidthR1(MaxNumberOfStrings, MaxNumberOfStringElements), WidthR2(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim NumLverge(MaxNumberOfStrings), VlChs(MaxNumberOfStrings, MaxNumberOfStringElements), VlWidth(MaxNumberOfStrings, MaxNumberOfStringElements), VlFOVdiff(MaxNumberOfStrings, MaxNumberOfStringElements), VlBOVdiff(MaxNumberOfStrings, MaxNumberOfStringElements), VlSlope(MaxNumberOfStrings, MaxNumberOfStringElements), Vldist(MaxNumberOfStrings, MaxNumberOfStringElements), VlAlternate(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim NumRverge(MaxNumberOfStrings), VrChs(MaxNumberOfStrings, MaxNumberOfStringElements), VrWidth(MaxNumberOfStrings, MaxNumberOfStringElements), VrFOVdiff(MaxNumberOfStrings, MaxNumberOfStringElements), VrBOVdiff(MaxNumberOfStrings, MaxNumberOfStringElements), VrSlope(MaxNumberOfStrings, MaxNumberOfStringElements), Vrdist(MaxNumberOfStrings, MaxNumberOfStringElements), VrAlternate(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim VertAlignCh(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim LVertAlignOffset(MaxNumberOfStrings, MaxNumberOfStringElements), LEdgeOffset(MaxNumberOfStrings, MaxNumberOfStringElements), RVertAlignOffset(MaxNumberOfStrings, MaxNumberOfStringElements), REdgeOffset(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim NumAlignChs(MaxNumberOfStrings), lowRail(MaxNumberOfStrings), LVertOffset(MaxNumberOfStrings, MaxNumberOfStringElements), RVertOffset(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim LBatterChs(MaxNumberOfStrings, MaxNumberOfStringElements), LVergeChs(MaxNumberOfStrings, MaxNumberOfStringElements), LCarrChs(MaxNumberOfStrings, MaxNumberOfStringElements), RCarrChs(MaxNumberOfStrings, MaxNumberOfStringElements), RVergeChs(MaxNumberOfStrings, MaxNumberOfStringElements), RBatterChs(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim LBatterXfall(MaxNumberOfStrings, 5, MaxNumberOfStringElements), RBatterXfall(MaxNumberOfStrings, 5, MaxNumberOfStringElements), LVergeXfall(MaxNumberOfStrings, 5, MaxNumberOfStringElements), RVergeXfall(MaxNumberOfStrings, 5, MaxNumberOfStringElements), LCarriageXfall(MaxNumberOfStrings, 5, MaxNumberOfStringElements), RCarriageXfall(MaxNumberOfStrings, 5, MaxNumberOfStringElements)
+        ReDim LBatterWidth(MaxNumberOfStrings, 5, MaxNumberOfStringElements), RBatterWidth(MaxNumberOfStrings, 5, MaxNumberOfStringElements), LVergeWidth(MaxNumberOfStrings, 5, MaxNumberOfStringElements), RVergeWidth(MaxNumberOfStrings, 5, MaxNumberOfStringElements), LCarriageWidth(MaxNumberOfStrings, 5, MaxNumberOfStringElements), RCarriageWidth(MaxNumberOfStrings, 5, MaxNumberOfStringElements)
+        ReDim NumLBatterChs(MaxNumberOfStrings), NumLVergeChs(MaxNumberOfStrings), NumLCarrChs(MaxNumberOfStrings), NumRBatterChs(MaxNumberOfStrings), NumRVergeChs(MaxNumberOfStrings), NumRCarrChs(MaxNumberOfStrings), LineFileForString(MaxNumberOfStrings)
+        ReDim LBatResoil(MaxNumberOfStrings, 5, MaxNumberOfStringElements), RBatResoil(MaxNumberOfStrings, 5, MaxNumberOfStringElements), LVrgResoil(MaxNumberOfStrings, 5, MaxNumberOfStringElements), RVrgResoil(MaxNumberOfStrings, 5, MaxNumberOfStringElements)
+        ReDim NumCtrVergeChs(MaxNumberOfStrings), CtrVergeChs(MaxNumberOfStrings, MaxNumberOfStringElements)
+        ReDim CtrVergeXfall(MaxNumberOfStrings, 5, MaxNumberOfStringElements), CtrVergeWidth(MaxNumberOfStrings, 5, MaxNumberOfStringElements), CtrVrgResoil(MaxNumberOfStrings, 5, MaxNumberOfStringElements)
+        ReDim alignmentOnlyRead(MaxNumberOfStrings), StringFileDateTimes(MaxNumberOfStrings)
         Dim a As Short
         For a = 0 To MaxNumberOfStrings
             StringFileDateTimes(a) = 0
         Next
-        ReDim StringReadFromSTG(4)
+        ReDim StringReadFromSTG(MaxNumberOfStrings)
     End Sub
 
     ''' <summary>

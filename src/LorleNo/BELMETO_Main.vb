@@ -276,7 +276,7 @@ Public Class BELMETO_Main
                 NumHoriz(0) += 1
                 If NumHoriz(0) >= UBound(ChStart, 2) Then
                     ReDim Preserve types(NumHoriz(0) + 10), northingOrigin(NumHoriz(0) + 10), eastingOrigin(NumHoriz(0) + 10), radiusOrigin(NumHoriz(0) + 10), geoLen(NumHoriz(0) + 10)
-                    ReDim Preserve ChStart(4, NumHoriz(0) + 10), ChOrigin(4, NumHoriz(0) + 10), EastOrigin(4, NumHoriz(0) + 10), NorthOrigin(4, NumHoriz(0) + 10), BrgOrigin(4, NumHoriz(0) + 10), radius(4, NumHoriz(0) + 10), RL(4, NumHoriz(0) + 10)
+                    ReDim Preserve ChStart(MaxNumberOfStrings, NumHoriz(0) + 10), ChOrigin(MaxNumberOfStrings, NumHoriz(0) + 10), EastOrigin(MaxNumberOfStrings, NumHoriz(0) + 10), NorthOrigin(MaxNumberOfStrings, NumHoriz(0) + 10), BrgOrigin(MaxNumberOfStrings, NumHoriz(0) + 10), radius(MaxNumberOfStrings, NumHoriz(0) + 10), RL(MaxNumberOfStrings, NumHoriz(0) + 10)
                 End If
                 Select Case vertEntity.Item(j).SubEntityType
                     Case AlignmentSubEntityType.Line
@@ -415,9 +415,9 @@ Public Class BELMETO_Main
                 ' ReDim Preserve can only change the last dimension; the first stays 0 to 4 and
                 ' the station dimension grows by 10 whenever the count reaches its upper bound.
                 If Numvert(0) >= UBound(LevChs, 2) Then
-                    ReDim Preserve LevChs(4, Numvert(0) + 10)
-                    ReDim Preserve Level(4, Numvert(0) + 10)
-                    ReDim Preserve LevRadius(4, Numvert(0) + 10)
+                    ReDim Preserve LevChs(MaxNumberOfStrings, Numvert(0) + 10)
+                    ReDim Preserve Level(MaxNumberOfStrings, Numvert(0) + 10)
+                    ReDim Preserve LevRadius(MaxNumberOfStrings, Numvert(0) + 10)
                 End If
                 If prof.Entities.Item(j).EntityType = ProfileEntityType.Circular Then
                     Numvert(0) += 1
@@ -439,9 +439,9 @@ Public Class BELMETO_Main
                     LevRadius(0, Numvert(0)) = Math.Sign(slope2 - slope1) * cir.Radius
                     Numvert(0) += 1
                     If Numvert(0) >= UBound(LevChs, 2) Then
-                        ReDim Preserve LevChs(4, Numvert(0) + 10)
-                        ReDim Preserve Level(4, Numvert(0) + 10)
-                        ReDim Preserve LevRadius(4, Numvert(0) + 10)
+                        ReDim Preserve LevChs(MaxNumberOfStrings, Numvert(0) + 10)
+                        ReDim Preserve Level(MaxNumberOfStrings, Numvert(0) + 10)
+                        ReDim Preserve LevRadius(MaxNumberOfStrings, Numvert(0) + 10)
                     End If
                     LevChs(0, Numvert(0)) = cir.PVIStation + cir.Length / 2
                     LevRadius(0, Numvert(0)) = 0.0#
@@ -475,9 +475,9 @@ Public Class BELMETO_Main
             'Finally Add in last coord
             Numvert(0) += 1
             If Numvert(0) >= UBound(LevChs, 2) Then
-                ReDim Preserve LevChs(4, Numvert(0) + 10)
-                ReDim Preserve Level(4, Numvert(0) + 10)
-                ReDim Preserve LevRadius(4, Numvert(0) + 10)
+                ReDim Preserve LevChs(MaxNumberOfStrings, Numvert(0) + 10)
+                ReDim Preserve Level(MaxNumberOfStrings, Numvert(0) + 10)
+                ReDim Preserve LevRadius(MaxNumberOfStrings, Numvert(0) + 10)
             End If
             LevChs(0, Numvert(0)) = prof.EndingStation
             Level(0, Numvert(0)) = prof.ElevationAt(LevChs(0, Numvert(0)))
