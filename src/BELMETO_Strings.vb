@@ -223,8 +223,8 @@ Module BELMETO_Strings
 
         Dim startCentreAngle As Double
         Dim startCentreChanged As Double, nextCentreChanged As Double
-        Dim angle As Double, xLength As Double, yLength As Double, Length2 As Double, AA As Double
-        Dim tmpX As Double, tmpBearing As Double
+        Dim offsetNorth As Double, alongEast As Double, offsetWest As Double, alongNorth As Double, chordAngle As Double
+        Dim chordLength As Double, chordBearing As Double
 
 Start:
 
@@ -240,19 +240,19 @@ Start:
                 ChOrigin = StartCh
                 radius = startRadius
                 rl = 0
-                RPC2(X1, Y1, X2, Y2, tmpBearing, tmpX)
+                RPC2(X1, Y1, X2, Y2, chordBearing, chordLength)
                 ' Asin is undefined when the chord exceeds the diameter, so the element is written
                 ' as a straight along the chord.
-                If tmpX > Math.Abs(2 * startRadius) Then
-                    BrgOrigin = tmpBearing
-                    Length = tmpX
+                If chordLength > Math.Abs(2 * startRadius) Then
+                    BrgOrigin = chordBearing
+                    Length = chordLength
                     radius = 0
                 Else
                     ' Worked example: R=100 and chord 100 give Asin(0.5) = 0.5236 rad, so the
                     ' bearing turns 30° and the arc length is 104.72. A negative radius flips the
                     ' turn, but the length stays positive.
-                    startCentreAngle = Math.Asin(tmpX / (2 * startRadius))
-                    BrgOrigin = tmpBearing - startCentreAngle
+                    startCentreAngle = Math.Asin(chordLength / (2 * startRadius))
+                    BrgOrigin = chordBearing - startCentreAngle
                     Length = 2 * startCentreAngle * startRadius
                 End If
                 eastOrigin = X1
@@ -300,26 +300,25 @@ Start:
                 t4 = startCentreChanged * startCentreChanged / (6 * nextRadius) - startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged / (336 * nextRadius * nextRadius * nextRadius) + startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged / (42240 * nextRadius * nextRadius * nextRadius * nextRadius * nextRadius) - startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged * startCentreChanged / (9676800 * nextRadius * nextRadius * nextRadius * nextRadius * nextRadius * nextRadius * nextRadius)
                 t3 = nextCentreChanged * nextCentreChanged / (6 * startRadius) - nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged / (336 * startRadius * startRadius * startRadius) + nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged / (42240 * startRadius * startRadius * startRadius * startRadius * startRadius) - nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged * nextCentreChanged / (9676800 * startRadius * startRadius * startRadius * startRadius * startRadius * startRadius * startRadius)
                 t2 = t4 - t3
-                RPC2(X1, Y1, X2, Y2, tmpBearing, tmpX)
+                RPC2(X1, Y1, X2, Y2, chordBearing, chordLength)
                 ' The chord must be non-zero and at least |t2|, or Asin returns NaN and every
                 ' output below inherits it.
-                AA = Math.Asin(t2 / tmpX)
-                BrgOrigin = tmpBearing - AA
+                chordAngle = Math.Asin(t2 / chordLength)
+                BrgOrigin = chordBearing - chordAngle
 
                 t2 = startCentreChanged - Math.Pow(startCentreChanged, 3) / (40 * Math.Pow(nextRadius, 2)) + Math.Pow(startCentreChanged, 5) / (3456 * Math.Pow(nextRadius, 4)) - Math.Pow(startCentreChanged, 7) / (599040 * Math.Pow(nextRadius, 6))
                 t3 = Math.Pow(startCentreChanged, 2) / (6 * nextRadius) - Math.Pow(startCentreChanged, 4) / (336 * Math.Pow(nextRadius, 3)) + Math.Pow(startCentreChanged, 6) / (42240 * Math.Pow(nextRadius, 5)) - Math.Pow(startCentreChanged, 8) / (9676800 * Math.Pow(nextRadius, 7))
 
-                ' These four names hold the east and north parts of the along-tangent distance t2
-                ' and the offset t3. They are not lengths or an angle.
-                xLength = Math.Sin(BrgOrigin) * t2
-                Length2 = Math.Cos(BrgOrigin) * t2
-                yLength = Math.Cos(BrgOrigin) * t3
-                angle = Math.Sin(BrgOrigin) * t3
+                ' The east and north parts of the along-tangent distance t2 and of the offset t3.
+                alongEast = Math.Sin(BrgOrigin) * t2
+                alongNorth = Math.Cos(BrgOrigin) * t2
+                offsetWest = Math.Cos(BrgOrigin) * t3
+                offsetNorth = Math.Sin(BrgOrigin) * t3
 
                 ' The origin is reached by stepping back from the end point X2,Y2. A negative
                 ' startCentreChanged makes t2 point against the bearing.
-                eastOrigin = X2 + xLength - yLength
-                northOrigin = Y2 + Length2 + angle
+                eastOrigin = X2 + alongEast - offsetWest
+                northOrigin = Y2 + alongNorth + offsetNorth
 
                 radius = startRadius
 
