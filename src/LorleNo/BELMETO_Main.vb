@@ -25,7 +25,7 @@ Public Class BELMETO_Main
         Dim fcPts As FeatureLinePointCollection
         Dim orient As String
         Dim objId As ObjectId
-        Dim UW As Boolean = False
+        Dim corridorsFound As Boolean = False
         Dim tr As Transaction
 
 
@@ -40,7 +40,7 @@ Public Class BELMETO_Main
                 ' The cleanup after this Try resets and disposes the dialog, and disposes the
                 ' transaction, only when this is set, that is when corridors existed and the dialog
                 ' was filled.
-                UW = True
+                corridorsFound = True
                 ' The upper bound is Count, so one slot is spare. Each corridor sits at the same
                 ' position as its line in the list, which lets a selected index pick it back out
                 ' of corrArr.
@@ -119,7 +119,7 @@ Public Class BELMETO_Main
 
         ' Errors raised during this cleanup are discarded.
         Try
-            If UW = True Then
+            If corridorsFound = True Then
                 dlg.Cursor = Cursors.Default
                 dlg.Dispose()
                 tr.Dispose()
@@ -160,7 +160,7 @@ Public Class BELMETO_Main
                 For Each id In al
 
                     alg = tr.GetObject(id, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
-                    dlg.stringList.Items.Add((id.ToString + " : " + alg.Name))
+                    dlg.stringList.Items.Add(id.ToString + " : " + alg.Name)
                 Next
                 dlg.ShowDialog()
                 Dim cp As Long
@@ -242,16 +242,16 @@ Public Class BELMETO_Main
 
     Private Sub createBELMETOAlignemnt(ByVal alg As Alignment, ByVal prof As Profile, ByVal dovert As Boolean)
 
-        Dim deg As Double
+        Dim halfAngle As Double
         Dim Currentlength As Double = 0
-        Dim Currentrad As Double = 0
-        Dim CurrentSpiralLength As Double = 0
+        Dim CurrentEndX As Double = 0
+        Dim CurrentEndY As Double = 0
         Dim j As Integer
         Dim k As Integer
         Dim slope1 As Double
         Dim slope2 As Double
         Dim dist As Double
-        Dim vertEntity As AlignmentEntity
+        Dim horizEntity As AlignmentEntity
         Dim direction As Integer
         Dim geoCount As Integer
 
@@ -271,33 +271,32 @@ Public Class BELMETO_Main
         Dim line As AlignmentSubEntityLine
         Dim spiral As AlignmentSubEntitySpiral
 
-        For Each vertEntity In alg.Entities
-            For j = 0 To vertEntity.SubEntityCount - 1
+        For Each horizEntity In alg.Entities
+            For j = 0 To horizEntity.SubEntityCount - 1
                 NumHoriz(0) += 1
                 If NumHoriz(0) >= UBound(ChStart, 2) Then
                     ReDim Preserve types(NumHoriz(0) + 10), northingOrigin(NumHoriz(0) + 10), eastingOrigin(NumHoriz(0) + 10), radiusOrigin(NumHoriz(0) + 10), geoLen(NumHoriz(0) + 10)
                     ReDim Preserve ChStart(MaxNumberOfStrings, NumHoriz(0) + 10), ChOrigin(MaxNumberOfStrings, NumHoriz(0) + 10), EastOrigin(MaxNumberOfStrings, NumHoriz(0) + 10), NorthOrigin(MaxNumberOfStrings, NumHoriz(0) + 10), BrgOrigin(MaxNumberOfStrings, NumHoriz(0) + 10), radius(MaxNumberOfStrings, NumHoriz(0) + 10), RL(MaxNumberOfStrings, NumHoriz(0) + 10)
                 End If
-                Select Case vertEntity.Item(j).SubEntityType
+                Select Case horizEntity.Item(j).SubEntityType
                     Case AlignmentSubEntityType.Line
-                        line = vertEntity.Item(j)
+                        line = horizEntity.Item(j)
                         eastingOrigin(NumHoriz(0)) = line.StartPoint.X
                         northingOrigin(NumHoriz(0)) = line.StartPoint.Y
                         ChStart(0, NumHoriz(0)) = line.StartStation
                         radiusOrigin(NumHoriz(0)) = 0.0#
                         types(NumHoriz(0)) = 0
                         ' Keeps the sub-entity with the greatest end station, whatever order the
-                        ' entities come in. Currentrad and CurrentSpiralLength hold that end
-                        ' point's X and Y, not a radius or a length; they become the closing row
-                        ' below.
+                        ' entities come in. CurrentEndX and CurrentEndY hold that end point's X
+                        ' and Y; they become the closing row below.
                         If line.EndStation > Currentlength Then
                             Currentlength = line.EndStation
-                            Currentrad = line.EndPoint.X
-                            CurrentSpiralLength = line.EndPoint.Y
+                            CurrentEndX = line.EndPoint.X
+                            CurrentEndY = line.EndPoint.Y
                         End If
 
                     Case AlignmentSubEntityType.Arc
-                        arc = vertEntity.Item(j)
+                        arc = horizEntity.Item(j)
                         eastingOrigin(NumHoriz(0)) = arc.StartPoint.X
                         northingOrigin(NumHoriz(0)) = arc.StartPoint.Y
                         ChStart(0, NumHoriz(0)) = arc.StartStation
@@ -311,12 +310,12 @@ Public Class BELMETO_Main
                         types(NumHoriz(0)) = 1
                         If arc.EndStation > Currentlength Then
                             Currentlength = arc.EndStation
-                            Currentrad = arc.EndPoint.X
-                            CurrentSpiralLength = arc.EndPoint.Y
+                            CurrentEndX = arc.EndPoint.X
+                            CurrentEndY = arc.EndPoint.Y
                         End If
 
                     Case AlignmentSubEntityType.Spiral
-                        spiral = vertEntity.Item(j)
+                        spiral = horizEntity.Item(j)
                         eastingOrigin(NumHoriz(0)) = spiral.StartPoint.X
                         northingOrigin(NumHoriz(0)) = spiral.StartPoint.Y
                         ChStart(0, NumHoriz(0)) = spiral.StartStation
@@ -328,8 +327,8 @@ Public Class BELMETO_Main
                         types(NumHoriz(0)) = 2
                         If spiral.EndStation > Currentlength Then
                             Currentlength = spiral.EndStation
-                            Currentrad = spiral.EndPoint.X
-                            CurrentSpiralLength = spiral.EndPoint.Y
+                            CurrentEndX = spiral.EndPoint.X
+                            CurrentEndY = spiral.EndPoint.Y
                         End If
                 End Select
             Next
@@ -343,8 +342,8 @@ Public Class BELMETO_Main
         'CALCULATE LAST COORD DATA
         NumHoriz(0) += 1
         ChStart(0, NumHoriz(0)) = Currentlength
-        eastingOrigin(NumHoriz(0)) = Currentrad
-        northingOrigin(NumHoriz(0)) = CurrentSpiralLength
+        eastingOrigin(NumHoriz(0)) = CurrentEndX
+        northingOrigin(NumHoriz(0)) = CurrentEndY
         radiusOrigin(NumHoriz(0)) = 0.0
         geoLen(NumHoriz(0)) = 0.0
         For j = 1 To NumHoriz(0)
@@ -425,11 +424,11 @@ Public Class BELMETO_Main
                     slope1 = cir.GradeIn
                     slope2 = cir.GradeOut
 
-                    ' Length / Radius is the angle the arc subtends in radians, so deg is half of
-                    ' it and vertCurveL the tangent length from the PVI. Example: length 100,
-                    ' radius 1000 gives 0.1, deg 0.05 and vertCurveL about 50.04.
-                    deg = (cir.Length / cir.Radius) / 2
-                    vertCurveL = cir.Radius * (Math.Tan(deg))
+                    ' Length / Radius is the angle the arc subtends in radians, so halfAngle is
+                    ' half of it and vertCurveL the tangent length from the PVI. Example: length
+                    ' 100, radius 1000 gives 0.1, halfAngle 0.05 and vertCurveL about 50.04.
+                    halfAngle = (cir.Length / cir.Radius) / 2
+                    vertCurveL = cir.Radius * (Math.Tan(halfAngle))
                     ' A circular curve adds two rows, its start back along the grade in and its
                     ' end forward along the grade out, each half the curve length from the PVI
                     ' station. The start row takes the radius, signed by the grade change as a
