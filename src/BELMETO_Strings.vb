@@ -180,7 +180,7 @@ Module BELMETO_Strings
                 sw.WriteLine(";CH START     CH ORIGIN     EASTING       NORTHING      BEARING       RADIUS        RL")
                 ' One line per element, in the header's column order. Index 0 is never written.
                 For c = 1 To NumHoriz(stringnum)
-                    LineString = ChStart(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & ChOrigin(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & EastOrigin(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & NorthOrigin(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & BrgOrigin(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & radius(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & RL(stringnum, c).ToString(CultureInfo.InvariantCulture)
+                    LineString = String.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3},{4},{5},{6}", ChStart(stringnum, c), ChOrigin(stringnum, c), EastOrigin(stringnum, c), NorthOrigin(stringnum, c), BrgOrigin(stringnum, c), radius(stringnum, c), RL(stringnum, c))
                     sw.WriteLine(LineString)
                 Next
                 'write out Vertical Alignment Data
@@ -188,7 +188,7 @@ Module BELMETO_Strings
                     sw.WriteLine("[LEFT VERTICAL ALIGNMENT]")
                     For c = 1 To Numvert(stringnum)
                         'LevChs, Level, LevRadius
-                        sw.WriteLine(LevChs(stringnum, c).ToString(CultureInfo.InvariantCulture) & " , " & Level(stringnum, c).ToString(CultureInfo.InvariantCulture) & "," & LevRadius(stringnum, c).ToString(CultureInfo.InvariantCulture))
+                        sw.WriteLine(String.Format(CultureInfo.InvariantCulture, "{0} , {1},{2}", LevChs(stringnum, c), Level(stringnum, c), LevRadius(stringnum, c)))
                     Next
                 End If
 

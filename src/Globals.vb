@@ -111,8 +111,8 @@ Module Globals
                             If isInList = True Then
                                 ' Example line: 3,"ROAD/ST",100.5,200.25,10, with a trailing
                                 ' comma.
-                                curline = i.ToString & ",""" & codes(i) & """," & _
-                                    x(i).ToString(CultureInfo.InvariantCulture) & "," & y(i).ToString(CultureInfo.InvariantCulture) & "," & z(i).ToString(CultureInfo.InvariantCulture) & ","
+                                curline = String.Format(CultureInfo.InvariantCulture, "{0},""{1}"",{2},{3},{4},", _
+                                    i, codes(i), x(i), y(i), z(i))
                                 .WriteLine(curline)
 
 
